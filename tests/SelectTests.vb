@@ -9,10 +9,11 @@ Public Class SelectTests
     Public Sub New()
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
-        Login = "127.0.0.1," & CType(probe.LocalEndpoint, IPEndPoint).Port
+        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        Login = "127.0.0.1," & port
         probe.Stop()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
-        Server = Process.Start(New ProcessStartInfo("dotnet", $"../../../../stubs/TdsServer/bin/Debug/net10.0/TdsServer.dll {Login.Split(","c)(1)} tester secret {folder}") With {
+        Server = Process.Start(New ProcessStartInfo("dotnet", $"../../../../stubs/TdsServer/bin/Debug/net10.0/TdsServer.dll {port} tester secret {folder}") With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
         Server.StandardOutput.ReadLine()
     End Sub
