@@ -11,8 +11,9 @@ Public Class MessengerSQLPlugin
     End Function
 
     Public Function Configure()
-        Dim newConfig As New About
-        newConfig.ShowDialog()
+        Using newConfig As New About
+            newConfig.ShowDialog()
+        End Using
     End Function
 
     Public Function GetPublishInfo(ByRef sPluginName As String, ByRef nCommandCount As Long, ByRef nTagCount As Long) As Boolean
@@ -44,21 +45,21 @@ Public Class MessengerSQLPlugin
         If s = "/xslct" Then
             ' Fields split on single spaces, so "/xslct host user pw db SELECT * FROM t" gives
             ' host, user, pw, db and "SELECT * FROM t ". Doubled spaces yield empty tokens.
-            Dim AllArgs() As String = sCommandArg.Split(" "c)
-            Dim hostname As String = AllArgs(0)
-            Dim user As String = AllArgs(1)
-            Dim pass As String = AllArgs(2)
-            Dim DBName As String = AllArgs(3)
-            Dim SQLStatement As String = ""
-            Dim returnChar As String = System.Environment.NewLine
-            sResult = ""
-            ' Every token from index 4 on is rejoined with one trailing space; none leaves an
-            ' empty statement.
-            For i As Integer = 4 To AllArgs.GetUpperBound(0)
-                SQLStatement &= AllArgs(i) & " "
-            Next
-
             Try
+                Dim AllArgs() As String = sCommandArg.Split(" "c)
+                Dim hostname As String = AllArgs(0)
+                Dim user As String = AllArgs(1)
+                Dim pass As String = AllArgs(2)
+                Dim DBName As String = AllArgs(3)
+                Dim SQLStatement As String = ""
+                Dim returnChar As String = System.Environment.NewLine
+                sResult = ""
+                ' Every token from index 4 on is rejoined with one trailing space; none leaves an
+                ' empty statement.
+                For i As Integer = 4 To AllArgs.GetUpperBound(0)
+                    SQLStatement &= AllArgs(i) & " "
+                Next
+
                 Dim connString As String = _
                         "Integrated Security=false; Server=" & hostname & _
                         "; User ID=" & user & "; Password=" & pass & _

@@ -41,5 +41,6 @@ Public Class SelectTests
         Assert.Contains("Login failed for user 'tester'.", Run("wrong db SELECT 1"))
         Assert.Contains("no such table: missing", Run("secret db SELECT * FROM missing"))
         Assert.Contains("CommandText property has not been initialized", Run("secret db"))
+        Assert.Contains("IndexOutOfRange", Run("secret"))
     End Sub
 End Class
