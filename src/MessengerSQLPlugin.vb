@@ -52,7 +52,6 @@ Public Class MessengerSQLPlugin
                 Dim pass As String = AllArgs(2)
                 Dim DBName As String = AllArgs(3)
                 Dim SQLStatement As String = ""
-                Dim returnChar As String = System.Environment.NewLine
                 sResult = ""
                 ' Every token from index 4 on is rejoined with one trailing space; none leaves an
                 ' empty statement.
