@@ -39,10 +39,9 @@ Public Class MessengerSQLPlugin
 
     Public Function ParseCommand(ByVal sCommand As String, ByVal sCommandArg As String, ByVal oConversationWnd As Object, ByRef sResult As String) As Boolean
         Dim Connection As Data.SqlClient.SqlConnection = Nothing
-        Dim s As String = sCommand.ToLower
         ' Matched case-insensitively, leading slash included; any other command returns False and
         ' leaves sResult untouched.
-        If s = "/xslct" Then
+        If sCommand.ToLower = "/xslct" Then
             ' Fields split on single spaces, so "/xslct host user pw db SELECT * FROM t" gives
             ' host, user, pw, db and "SELECT * FROM t ". Doubled spaces yield empty tokens.
             Try
