@@ -4,13 +4,13 @@ Public Class SelectTests
 
     Private ReadOnly Plugin As New MessengerSQLPlugin.MessengerSQLPlugin
     Private ReadOnly Server As Process
-    Private ReadOnly Login As String
+    Private ReadOnly Hostname As String
 
     Public Sub New()
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
-        Login = "127.0.0.1," & port
+        Hostname = "127.0.0.1," & port
         probe.Stop()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
         Server = Process.Start(New ProcessStartInfo("dotnet", $"../../../../stubs/TdsServer/bin/Debug/net10.0/TdsServer.dll {port} tester secret {folder}") With {
@@ -24,7 +24,7 @@ Public Class SelectTests
 
     Private Function Run(args As String) As String
         Dim result As String = Nothing
-        Assert.True(Plugin.ParseCommand("/XSLCT", Login & " tester " & args, Nothing, result))
+        Assert.True(Plugin.ParseCommand("/XSLCT", Hostname & " tester " & args, Nothing, result))
         Return result
     End Function
 
